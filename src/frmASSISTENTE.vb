@@ -302,9 +302,9 @@ Public Class frmASSISTENTE
         ElseIf cboTIPO_DB.SelectedIndex = 1 Then
             dadosArquivo.SQLServerAutenticacaoWindows = False
             If cboAUTENTICACAO.SelectedIndex = 0 Then
-                dadosArquivo.TipoBancoDados = TiposBancoDeDados.Oracle
+                dadosArquivo.TipoBancoDados = TiposBancoDeDados.OracleNuget
             Else
-                dadosArquivo.TipoBancoDados = TiposBancoDeDados.OracleXE
+                dadosArquivo.TipoBancoDados = TiposBancoDeDados.Oracle
             End If
         ElseIf cboTIPO_DB.SelectedIndex = 2 Then
             dadosArquivo.TipoBancoDados = TiposBancoDeDados.Firebird
@@ -340,9 +340,9 @@ Public Class frmASSISTENTE
         ElseIf cboTIPO_DB.SelectedIndex = 1 Then
 
             If cboAUTENTICACAO.SelectedIndex = 0 Then
-                dadosArquivo.TipoBancoDados = TiposBancoDeDados.Oracle
+                dadosArquivo.TipoBancoDados = TiposBancoDeDados.OracleNuget
             Else
-                dadosArquivo.TipoBancoDados = TiposBancoDeDados.OracleXE
+                dadosArquivo.TipoBancoDados = TiposBancoDeDados.Oracle
             End If
 
         ElseIf cboTIPO_DB.SelectedIndex = 2 Then

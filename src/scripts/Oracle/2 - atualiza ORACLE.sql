@@ -1,0 +1,1 @@
+UPDATE configs SET valor = '2' WHERE codigo = 1

@@ -1,0 +1,9 @@
+CREATE DATABASE [{NOME_BANCO}]
+GO
+USE [{NOME_BANCO}]
+GO
+CREATE TABLE configs (codigo INT NOT NULL PRIMARY KEY, valor VARCHAR(100))
+GO
+CREATE TABLE arquivo_fotos (codigo INT NOT NULL PRIMARY KEY, dados IMAGE)
+GO
+INSERT INTO configs (codigo, valor) VALUES (1, '1')
