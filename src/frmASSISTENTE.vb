@@ -418,6 +418,8 @@ Public Class frmASSISTENTE
     End Sub
 
     Private Sub frmASSISTENTE_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+        ' Under Mono, Shown still comes after Load closed the form (-forcasqlce).
+        If Me.IsDisposed Then Exit Sub
         Me.Size = New Size(585, 318)
         Me.CenterToScreen()
     End Sub

@@ -689,7 +689,7 @@ Public Class frmCONFIG
                         ' Each non-null binary value becomes "0x" followed by the Hex of at most
                         ' its first 100 bytes. For example, a 300-byte value shows only its first
                         ' 100 bytes in the grid.
-                        ByteValue = System.Text.Encoding.ASCII.GetBytes(System.Text.Encoding.ASCII.GetString(CType(dr.Item(ArrayColunas(I) & "_"), Byte())))
+                        ByteValue = CType(dr.Item(ArrayColunas(I) & "_"), Byte())
                         TempString = "0x"
                         For J = 0 To ByteValue.Length - 1
                             If J < 100 Then

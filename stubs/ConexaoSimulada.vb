@@ -4,6 +4,7 @@
 ' keeps the .sdf file itself, a bare name taken beside the program; Oracle keeps a file per server
 ' and user, the user's schema being taken as there. No credentials are checked.
 Imports System.Data.Common
+Imports System.Reflection
 Imports System.Text.RegularExpressions
 Imports Galnelia.Comum
 Imports Mono.Data.Sqlite
@@ -60,6 +61,16 @@ Namespace Galnelia.DBA
 
         Private Sub AbreArquivo(ByVal Arquivo As String)
             Abre(New SqliteConnection("Data Source=" & Arquivo))
+        End Sub
+
+        ''' <summary>
+        ''' Mono.Data.Sqlite's command cancels only a reader that it has handed out, and a query runs
+        ''' its first step before that; the connection's own interrupt stops it at any point.
+        ''' </summary>
+        Public Overrides Sub Cancela()
+            If Conexao Is Nothing Then Exit Sub
+            Dim sqlite As Object = GetType(SqliteConnection).GetField("_sql", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Conexao)
+            sqlite.GetType().GetMethod("Cancel", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(sqlite, Nothing)
         End Sub
 
         ''' <summary>

@@ -81,7 +81,7 @@ Namespace Galnelia.DBA
             Return tabela
         End Function
 
-        Public Sub Cancela() Implements IDBConnection.Cancela
+        Public Overridable Sub Cancela() Implements IDBConnection.Cancela
             Dim comando As DbCommand = comandoAtual
             If comando IsNot Nothing Then comando.Cancel()
         End Sub
