@@ -424,6 +424,19 @@ Public Class frmASSISTENTE
         Me.CenterToScreen()
     End Sub
 
+    ''' <summary>
+    ''' The button shows for Firebird only. As in frmCONFIG, the file need not exist yet.
+    ''' </summary>
+    Private Sub btnPROCURAR_BANCO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPROCURAR_BANCO.Click
+        Using obj As New OpenFileDialog
+            obj.Filter = mSessao.TraduzPalavra("Banco de dados Firebird") & "|*.fdb|" & mSessao.TraduzPalavra("Todos os arquivos") & "|*.*"
+            obj.CheckFileExists = False
+            If obj.ShowDialog = Windows.Forms.DialogResult.OK Then
+                txtNOME_BANCO.Text = obj.FileName
+            End If
+        End Using
+    End Sub
+
     Private Sub btnLISTA_DB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLISTA_DB.Click
         Dim FORM As New frmLISTA_DB
         ' An empty instance name yields just the server, otherwise server\instance.

@@ -29,8 +29,10 @@ Namespace Galnelia.Comum
             enviaTabelas = RetornaTabelas
         End Sub
 
+        ''' <summary>
+        ''' A Consultas runs one script: a cancel that comes before the run starts stops it too.
+        ''' </summary>
         Public Sub ExecutaScripts(ByVal Script As String, ByVal NomeBanco As String)
-            cancelado = False
             Try
                 conexao = Cria_Database(mSessao)
             Catch ex As Exception

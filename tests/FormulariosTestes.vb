@@ -43,4 +43,42 @@ Public Class FormulariosTestes
                          grade.Rows.Cast(Of DataGridViewRow).Select(Function(l) CStr(l.Cells(1).Value)))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ProcurarArquivos_PreenchemOCampoDeCadaUm()
+        Dim arquivo As String = IO.Path.Combine(Application.StartupPath, NomeNovo("escolhido") & ".fdb")
+        Using assistente As New frmASSISTENTE, config As New frmCONFIG, janelas As New Janelas
+            assistente.Show()
+            Janelas.Clica(assistente, "btnINICIAR")
+            Janelas.Controle(Of ComboBox)(assistente, "cboTIPO_DB").SelectedIndex = 2
+            config.Show()
+            Janelas.Controle(Of ComboBox)(config, "cboTIPO_DB").SelectedIndex = 2
+
+            For Each campo In {New With {.Janela = CType(assistente, Form), .Botao = "btnPROCURAR_BANCO", .Texto = "txtNOME_BANCO"},
+                               New With {.Janela = CType(config, Form), .Botao = "btnPROCURAR_BANCO", .Texto = "txtNOME_BANCO"},
+                               New With {.Janela = CType(config, Form), .Botao = "btnPROCURAR_NBACKUP", .Texto = "txtCAMINHO_NBACKUP"}}
+                janelas.Quando("DialogForm", Sub(dialogo) Janelas.EscolheArquivo(dialogo, arquivo))
+                Janelas.Clica(campo.Janela, campo.Botao)
+                Assert.Equal(arquivo, Janelas.Controle(Of TextBox)(campo.Janela, campo.Texto).Text)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ListaDeServidores_SemEnumeradorDizQueNaoLeuECancelarFecha()
+        Using config As New frmCONFIG, janelas As New Janelas
+            config.Show()
+            Dim servidor = Janelas.Controle(Of TextBox)(config, "txtSERVIDOR")
+            servidor.Text = "anterior"
+            Dim aviso As String = Nothing
+            janelas.Quando("frmLISTA_DB", Sub(lista)
+                                              aviso = Janelas.Controle(Of Label)(lista, "lblMENSAGEM").Text
+                                              Janelas.Clica(lista, "btnCANCELAR")
+                                          End Sub)
+            Janelas.Clica(config, "btnLISTA_DB")
+            ' Mono has no SqlDataSourceEnumerator.
+            Assert.Equal("Não foi possível ler a lista de servidores", aviso)
+            Assert.Equal("anterior", servidor.Text)
+        End Using
+    End Sub
 End Class
