@@ -27,8 +27,7 @@ Namespace Galnelia.DBA
         End Sub
 
         Private Function NovaConexao(ByVal Arquivo As String) As FbConnection
-            ' The forms join the program's folder and the file with a backslash.
-            dados.Database = Arquivo.Replace("\"c, IO.Path.DirectorySeparatorChar)
+            dados.Database = Caminho(Arquivo)
             Return New FbConnection(dados.ConnectionString)
         End Function
 

@@ -43,20 +43,16 @@ Namespace Galnelia.DBA
             End If
         End Sub
 
-        ' The forms join folders and files with a backslash, which SQLite takes as part of a name.
-        Private Shared Function Caminho(ByVal Arquivo As String) As String
-            Return Arquivo.Replace("\"c, IO.Path.DirectorySeparatorChar)
-        End Function
-
         Private Function ArquivoDoBanco(ByVal Nome As String) As String
             Return IO.Path.Combine(pastaServidor, Nome & EXTENSAO)
         End Function
 
         Private Sub AbreBanco(ByVal Nome As String)
-            If Not IO.File.Exists(ArquivoDoBanco(Nome)) Then
+            Dim arquivo As String = ArquivoDoBanco(Nome)
+            If Not IO.File.Exists(arquivo) Then
                 Throw New InvalidOperationException(String.Format("Não foi possível abrir o banco de dados ""{0}""", Nome))
             End If
-            AbreArquivo(ArquivoDoBanco(Nome))
+            AbreArquivo(arquivo)
         End Sub
 
         Private Sub AbreArquivo(ByVal Arquivo As String)

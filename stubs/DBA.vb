@@ -48,6 +48,11 @@ Namespace Galnelia.DBA
         ''' </summary>
         Protected MustOverride Function ExecutaComandoDeBanco(ByVal SQL As String) As Boolean
 
+        ' The forms join folders and files with a backslash, which the engines take as part of a name.
+        Protected Shared Function Caminho(ByVal Arquivo As String) As String
+            Return Arquivo.Replace("\"c, IO.Path.DirectorySeparatorChar)
+        End Function
+
         Protected Sub Abre(ByVal NovaConexao As DbConnection)
             NovaConexao.Open()
             If Conexao IsNot Nothing Then Conexao.Dispose()
