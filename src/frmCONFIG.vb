@@ -517,9 +517,10 @@ Public Class frmCONFIG
             If obj.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Try
                     Using objArquivo As New System.IO.StreamWriter(obj.FileName, False, System.Text.Encoding.Default)
-                        ' RichTextBox text uses LF line breaks, which are written out as CRLF.
+                        ' RichTextBox text uses LF line breaks (Mono's keeps the CRLF of an opened
+                        ' file); each line break is written out as one CRLF.
                         ' Both opening and saving use Encoding.Default, the system ANSI code page.
-                        objArquivo.Write(txtSCRIPT.Text.Replace(vbLf, vbCrLf))
+                        objArquivo.Write(txtSCRIPT.Text.Replace(vbCrLf, vbLf).Replace(vbLf, vbCrLf))
                         objArquivo.Close()
                     End Using
                 Catch ex As Exception
@@ -540,7 +541,7 @@ Public Class frmCONFIG
         If obj.CriouBancoComSucesso Then
             SalvaDados()
         End If
-        obj = Nothing
+        obj.Dispose()
     End Sub
 
     Private Sub lnkATUALIZAR_BANCO_DE_DADOS_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkATUALIZAR_BANCO_DE_DADOS.LinkClicked
@@ -549,7 +550,7 @@ Public Class frmCONFIG
 
         obj.InformaAcao(mSessao, frmEXEC_SCRIPT.TAcao.AtualizarBanco, dadosArquivo)
         obj.ShowDialog()
-        obj = Nothing
+        obj.Dispose()
     End Sub
 
     Private Sub btnSALVAR_RESULTADO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSALVAR_RESULTADO.Click
@@ -693,7 +694,7 @@ Public Class frmCONFIG
                         TempString = "0x"
                         For J = 0 To ByteValue.Length - 1
                             If J < 100 Then
-                                TempString &= Hex(ByteValue(J))
+                                TempString &= Hex(ByteValue(J)).PadLeft(2, "0"c)
                             Else
                                 Exit For
                             End If

@@ -4,11 +4,14 @@ Public Class BancoTestes
 
     ''' <summary>
     ''' Clicks one of frmCONFIG's links that open frmEXEC_SCRIPT there: Iniciar, Ver resultados and
-    ''' Fechar, as a person would; returns what frmRESULTADOS listed, a line a command.
+    ''' Fechar, as a person would; checks that the link disposed it, and returns what frmRESULTADOS
+    ''' listed, a line a command.
     ''' </summary>
     Private Shared Function ExecutaPeloFrmCONFIG(ByVal Config As frmCONFIG, ByVal Link As String, ByVal janelas As Janelas, Optional ByVal Cancelar As Boolean = False) As List(Of String)
         Dim linhas As New List(Of String)
+        Dim janela As Form = Nothing
         janelas.Quando("frmEXEC_SCRIPT", Sub(execucao)
+                                             janela = execucao
                                              Janelas.Clica(execucao, "btnINICIAR")
                                              Janelas.Clica(execucao, "btnVER_RESULTADOS")
                                              Janelas.Clica(execucao, "btnFECHAR")
@@ -26,6 +29,7 @@ Public Class BancoTestes
                                             resultados.Close()
                                         End Sub)
         Janelas.Clica(Config, Link)
+        Assert.True(janela.IsDisposed)
         Return linhas
     End Function
 

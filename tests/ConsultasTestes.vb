@@ -78,11 +78,11 @@ Public Class ConsultasTestes
 
     <Fact>
     Public Sub Executar_MostraUmValorBinarioComoHexDeSeusBytes()
-        Consulta(CriaBancoSqlServer(), "INSERT INTO arquivo_fotos (codigo, dados) VALUES (1, X'FFD8')")
+        Consulta(CriaBancoSqlServer(), "INSERT INTO arquivo_fotos (codigo, dados) VALUES (1, X'FF0AD8')")
 
         Using config As frmCONFIG = AbrePainel()
             Executa(config, "select dados from arquivo_fotos")
-            Assert.Equal("0xFFD8", Celula(config, 0))
+            Assert.Equal("0xFF0AD8", Celula(config, 0))
         End Using
     End Sub
 
@@ -116,21 +116,17 @@ Public Class ConsultasTestes
     End Sub
 
     <Fact>
-    Public Sub SalvarEAbrir_DevolvemOMesmoScript()
-        Dim arquivo As String = Caminho(".sql")
+    Public Sub AbrirESalvar_GravamUmCRLFPorLinha()
+        Dim aberto As String = Caminho(".sql"), salvo As String = Caminho(".sql")
+        IO.File.WriteAllText(aberto, "select 1" & vbCrLf & "GO" & vbCrLf & "select 'configuração'" & vbCrLf, System.Text.Encoding.Default)
 
         Using config As frmCONFIG = AbrePainel(), janelas As New Janelas
-            Dim script = Janelas.Controle(Of RichTextBox)(config, "txtSCRIPT")
-            script.Text = "select 1" & vbLf & "GO" & vbLf & "select 'configuração'"
-            Dim original As String = script.Text
-            janelas.Quando("DialogForm", Sub(dialogo) Janelas.EscolheArquivo(dialogo, arquivo))
-            Janelas.Clica(config, "btnSALVAR_SCRIPT")
-            script.Text = ""
-            janelas.Quando("DialogForm", Sub(dialogo) Janelas.EscolheArquivo(dialogo, arquivo))
+            janelas.Quando("DialogForm", Sub(dialogo) Janelas.EscolheArquivo(dialogo, aberto))
             Janelas.Clica(config, "btnABRIR_SCRIPT")
-            ' The file has CRLF line breaks; Mono's RichTextBox keeps them where Windows' makes LF.
-            Assert.Equal(original, script.Text.Replace(vbCr, ""))
+            janelas.Quando("DialogForm", Sub(dialogo) Janelas.EscolheArquivo(dialogo, salvo))
+            Janelas.Clica(config, "btnSALVAR_SCRIPT")
         End Using
+        Assert.Equal(IO.File.ReadAllBytes(aberto), IO.File.ReadAllBytes(salvo))
     End Sub
 
     <Fact>

@@ -5,8 +5,6 @@ Imports System.Reflection
 ''' <summary>
 ''' Answers from a timer the windows that a job opens modally, as a person would: keeps the text of
 ''' each message box and closes it, and hands another window to the action given for its type, once.
-''' At the end it disposes the windows it saw closed: under Mono, the finalizer of a form closed
-''' without Dispose crashes once its owner is gone.
 ''' </summary>
 Friend Class Janelas
     Implements IDisposable
@@ -15,7 +13,6 @@ Friend Class Janelas
     Public ReadOnly Mensagens As New List(Of String)
     Private ReadOnly acoes As New List(Of KeyValuePair(Of String, Action(Of Form)))
     Private ReadOnly respondidas As New HashSet(Of Form)
-    Private ReadOnly vistas As New HashSet(Of Form)
     Private WithEvents relogio As New Timer With {.Interval = 50}
 
     Public Sub New()
@@ -28,7 +25,6 @@ Friend Class Janelas
 
     Private Sub relogio_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles relogio.Tick
         For Each janela As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            vistas.Add(janela)
             If Not janela.Visible OrElse respondidas.Contains(janela) Then Continue For
             If janela.GetType().Name = "MessageBoxForm" Then
                 respondidas.Add(janela)
@@ -84,8 +80,5 @@ Friend Class Janelas
 
     Public Sub Dispose() Implements IDisposable.Dispose
         relogio.Dispose()
-        For Each janela As Form In vistas
-            If Not janela.Visible Then janela.Dispose()
-        Next
     End Sub
 End Class
