@@ -123,6 +123,7 @@ Public Class frmEXEC_SCRIPT
     Public Sub FazExecucao()
 
         ocorreu_erro_criacao = False
+        ocorreu_erro = False
 
         Dim params(1) As String
         Dim script As StreamReader
@@ -182,6 +183,7 @@ Public Class frmEXEC_SCRIPT
             If Not silencioso Then
                 MsgBox(mSessao.TraduzPalavra("Arquivo de script não encontrado", False, False), MsgBoxStyle.Critical)
             End If
+            If oper = TAcao.CriarBanco Then ocorreu_erro_criacao = True
             Me.Close()
 
         Else
@@ -224,8 +226,9 @@ Public Class frmEXEC_SCRIPT
                 FazExecucao()
             End If
 
-            ' Automatic and silent runs never show the success message.
-            If Not primeira_acao_silenciosa And Not silencioso And Not IniciarExecucaoAutomatica Then
+            ' Automatic and silent runs, and runs that reported an error, never show the success
+            ' message.
+            If Not primeira_acao_silenciosa And Not silencioso And Not IniciarExecucaoAutomatica And Not ocorreu_erro Then
 
                 MsgBox(mSessao.TraduzPalavra("Processo concluído com êxito", False, False), MsgBoxStyle.Information)
 

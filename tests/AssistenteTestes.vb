@@ -61,6 +61,20 @@ Public Class AssistenteTestes
         denovo.Close()
     End Sub
 
+    <Fact>
+    Public Sub Iniciar_SemOScriptDeCriacao_FalhaSemSalvar()
+        Dim script As String = Janelas.CaminhoApp & "scripts\SQL Server\1 - criacao SQL SERVER.sql"
+        IO.File.Move(script, script & ".bak")
+        Try
+            Dim assistente As frmASSISTENTE = CriaPeloAssistente(0, "localhost\SQLEXPRESS", NomeNovo("assistente"))
+            Assert.False(assistente.IsDisposed)
+            Assert.False(IO.File.Exists(ARQUIVO_INI))
+            assistente.Close()
+        Finally
+            IO.File.Move(script & ".bak", script)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData(0)>
     <InlineData(1)>

@@ -92,23 +92,58 @@ Public Class BancoTestes
         Assert.True(CarregaIni().SQLServerAutenticacaoWindows)
     End Sub
 
+    ''' <summary>A query that runs until it is cancelled.</summary>
+    Private Const CONSULTA_LONGA As String = "WITH RECURSIVE c(x) AS (SELECT 1 UNION ALL SELECT x + 1 FROM c WHERE x < 2000000000) SELECT count(*) FROM c"
+
     <Fact>
-    Public Sub Cancelar_ParaAExecucao()
+    Public Sub Cancelar_ParaAExecucao_SemDizerQueConcluiu()
         Dim dados = CriaBancoSqlServer()
         Dim script As String = Janelas.CaminhoApp & "scripts\SQL Server\2 - atualiza SQL SERVER.sql"
         Dim original As String = IO.File.ReadAllText(script)
         Dim linhas As List(Of String)
+        Dim mensagens As List(Of String)
         Try
-            IO.File.WriteAllText(script, "WITH RECURSIVE c(x) AS (SELECT 1 UNION ALL SELECT x + 1 FROM c WHERE x < 2000000000) SELECT count(*) FROM c" & vbCrLf &
-                                         "GO" & vbCrLf & "UPDATE configs SET valor = '3'")
+            IO.File.WriteAllText(script, CONSULTA_LONGA & vbCrLf & "GO" & vbCrLf & "UPDATE configs SET valor = '3'")
             Using config As New frmCONFIG, janelas As New Janelas
                 config.Show()
                 linhas = ExecutaPeloFrmCONFIG(config, "lnkATUALIZAR_BANCO_DE_DADOS", janelas, Cancelar:=True)
+                mensagens = janelas.Mensagens
             End Using
         Finally
             IO.File.WriteAllText(script, original)
         End Try
         Assert.Equal(" | Execução cancelada", linhas.Last())
+        Assert.Empty(mensagens)
         Assert.Equal("2", Consulta(dados, "select valor from configs").Rows(0)(0))
+    End Sub
+
+    <Fact>
+    Public Sub CriarBanco_IniciadoDeNovoDepoisDeCancelar_TambemAtualiza()
+        Dim script As String = Janelas.CaminhoApp & "scripts\Oracle\1 - criacao ORACLE.sql"
+        Dim original As String = IO.File.ReadAllText(script)
+        Try
+            IO.File.WriteAllText(script, CONSULTA_LONGA)
+            Using config As New frmCONFIG, janelas As New Janelas
+                config.Show()
+                Janelas.Controle(Of ComboBox)(config, "cboTIPO_DB").SelectedIndex = 1
+                Janelas.Controle(Of TextBox)(config, "txtSERVIDOR").Text = NomeNovo("oracle")
+                Janelas.Controle(Of TextBox)(config, "txtUSUARIO").Text = "usuario"
+                ' Cancelled, then started again on the script as it was.
+                janelas.Quando("frmEXEC_SCRIPT", Sub(execucao)
+                                                     Janelas.Clica(execucao, "btnINICIAR")
+                                                     IO.File.WriteAllText(script, original)
+                                                     Janelas.Clica(execucao, "btnINICIAR")
+                                                     Janelas.Clica(execucao, "btnFECHAR")
+                                                 End Sub)
+                janelas.Quando("frmEXEC_SCRIPT", Sub(execucao)
+                                                     Janelas.Espera(500)
+                                                     Janelas.Clica(execucao, "btnCANCELAR")
+                                                 End Sub)
+                Janelas.Clica(config, "lnkCRIAR_BANCO_DE_DADOS")
+            End Using
+        Finally
+            IO.File.WriteAllText(script, original)
+        End Try
+        Assert.Equal("2", Consulta(CarregaIni(), "select valor from configs").Rows(0)(0))
     End Sub
 End Class
