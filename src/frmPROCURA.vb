@@ -11,7 +11,7 @@ Public Class frmPROCURA
 		grid = DataGrid
 	End Sub
 	
-	Private Sub btnCANCELAR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFECHAR.Click
+	Private Sub btnFECHAR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFECHAR.Click
 		Me.Close()
 	End Sub
 
@@ -36,18 +36,18 @@ Public Class frmPROCURA
 			End If
 		End If
 			
-		For lgco As Integer = linha To grid.Rows.Count - 1
-			For cocout As Integer = coluna To grid.Columns.Count - 1
-				Dim cont As Object = grid.Rows(lgco).Cells(cocout).Value
+		For lin As Integer = linha To grid.Rows.Count - 1
+			For col As Integer = coluna To grid.Columns.Count - 1
+				Dim conteudo As Object = grid.Rows(lin).Cells(col).Value
 				' An empty cell is searched as an empty string so ToString can be called.
-				If cont Is Nothing Then
-					cont = ""
+				If conteudo Is Nothing Then
+					conteudo = ""
 				End If
 				
 				' Upper-casing both sides makes the substring match ignore case.
-				If cont.ToString().ToUpper().Contains(txtPROCURA.Text.ToUpper()) Then
-					grid.CurrentCell = grid.Rows(lgco).Cells(cocout)
-					grid.FirstDisplayedScrollingColumnIndex = cocout
+				If conteudo.ToString().ToUpper().Contains(txtPROCURA.Text.ToUpper()) Then
+					grid.CurrentCell = grid.Rows(lin).Cells(col)
+					grid.FirstDisplayedScrollingColumnIndex = col
 					Exit Sub
 				End If
 			Next
