@@ -366,7 +366,7 @@ Public Class frmASSISTENTE
     ''' stays open for another try. On the choice panel it moves to the connection panel or hands
     ''' over to frmCONFIG.
     ''' </summary>
-    Private Sub btnCONCLUIR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnINICIAR.Click
+    Private Sub btnINICIAR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnINICIAR.Click
 
         If pnlCONFIG.Visible Then
 
@@ -442,7 +442,7 @@ Public Class frmASSISTENTE
         ' An empty instance name yields just the server, otherwise server\instance.
         If FORM.ShowDialog = Windows.Forms.DialogResult.OK Then
             If FORM.NomeInstancia.Length = 0 Then
-                txtSERVIDOR.Text = String.Format("{0}", FORM.NomeServidor)
+                txtSERVIDOR.Text = FORM.NomeServidor
             Else
                 txtSERVIDOR.Text = String.Format("{0}\{1}", FORM.NomeServidor, FORM.NomeInstancia)
             End If
