@@ -292,13 +292,13 @@ Public Class frmCONFIG
     End Sub
 
     Private Sub cboAUTENTICACAO_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboAUTENTICACAO.SelectedIndexChanged
-        Dim msk As Boolean = False
+        Dim SQL_AUTENTICACAO_WINDOWS As Boolean = False
         ' The fields are cleared, not just disabled. Switching to Windows authentication or SQL
         ' Server CE therefore drops the typed user and password.
         If (cboAUTENTICACAO.SelectedIndex = 0 And cboTIPO_DB.SelectedIndex = 0) Or cboTIPO_DB.SelectedIndex = 3 Then
-            msk = True
+            SQL_AUTENTICACAO_WINDOWS = True
         End If
-        If msk Then
+        If SQL_AUTENTICACAO_WINDOWS Then
             txtSENHA.Enabled = False
             txtSENHA.Text = ""
             txtUSUARIO.Enabled = False
@@ -662,7 +662,6 @@ Public Class frmCONFIG
         dgvRESULTADO.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
         Dim ArrayColunas As List(Of String) = New List(Of String)
         Dim TempString As String
-        Dim ArrayNomesReservado As List(Of String) = New List(Of String)
         TempString = ""
         Dim I, J As Integer
 
