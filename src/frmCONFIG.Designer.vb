@@ -33,9 +33,9 @@ Partial Class frmCONFIG
         Me.btnLISTA_DB = New Galnelia.ControlsNet.secFLATBOTAO
         Me.btnPROCURAR_BANCO = New Galnelia.ControlsNet.secFLATBOTAO
         Me.SecPANEL2 = New Galnelia.ControlsNet.secPANEL
-        Me.SecFLATBOTAO2 = New Galnelia.ControlsNet.secFLATBOTAO
-        Me.SecFLATBOTAO1 = New Galnelia.ControlsNet.secFLATBOTAO
-        Me.btnVER_RESULTADOS = New Galnelia.ControlsNet.secFLATBOTAO
+        Me.btnSAIR = New Galnelia.ControlsNet.secFLATBOTAO
+        Me.btnCONSULTAS_SQL = New Galnelia.ControlsNet.secFLATBOTAO
+        Me.btnCONFIGURAR_CONEXAO = New Galnelia.ControlsNet.secFLATBOTAO
         Me.pnlCONFIG = New Galnelia.ControlsNet.secPANEL
         Me.txtUSUARIO = New Galnelia.ControlsNet.secTEXT
         Me.txtSENHA = New Galnelia.ControlsNet.secTEXT
@@ -199,73 +199,73 @@ Partial Class frmCONFIG
         Me.SecPANEL2.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
                     Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
         Me.SecPANEL2.BackColor = System.Drawing.Color.White
-        Me.SecPANEL2.Controls.Add(Me.SecFLATBOTAO2)
-        Me.SecPANEL2.Controls.Add(Me.SecFLATBOTAO1)
-        Me.SecPANEL2.Controls.Add(Me.btnVER_RESULTADOS)
+        Me.SecPANEL2.Controls.Add(Me.btnSAIR)
+        Me.SecPANEL2.Controls.Add(Me.btnCONSULTAS_SQL)
+        Me.SecPANEL2.Controls.Add(Me.btnCONFIGURAR_CONEXAO)
         Me.SecPANEL2.Location = New System.Drawing.Point(12, 12)
         Me.SecPANEL2.Name = "SecPANEL2"
         Me.SecPANEL2.Size = New System.Drawing.Size(177, 413)
         Me.SecPANEL2.TabIndex = 10
         '
-        'SecFLATBOTAO2
+        'btnSAIR
         '
-        Me.SecFLATBOTAO2.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.SecFLATBOTAO2.FlatAppearance.BorderSize = 0
-        Me.SecFLATBOTAO2.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
-        Me.SecFLATBOTAO2.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
-        Me.SecFLATBOTAO2.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.SecFLATBOTAO2.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.SecFLATBOTAO2.ForeColor = System.Drawing.Color.MediumBlue
-        Me.SecFLATBOTAO2.Image = CType(resources.GetObject("SecFLATBOTAO2.Image"), System.Drawing.Image)
-        Me.SecFLATBOTAO2.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.SecFLATBOTAO2.Location = New System.Drawing.Point(11, 95)
-        Me.SecFLATBOTAO2.Name = "SecFLATBOTAO2"
-        Me.SecFLATBOTAO2.Size = New System.Drawing.Size(152, 33)
-        Me.SecFLATBOTAO2.TabIndex = 143
-        Me.SecFLATBOTAO2.TabStop = False
-        Me.SecFLATBOTAO2.Text = "Sair"
-        Me.SecFLATBOTAO2.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.SecFLATBOTAO2.UseVisualStyleBackColor = True
+        Me.btnSAIR.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.btnSAIR.FlatAppearance.BorderSize = 0
+        Me.btnSAIR.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
+        Me.btnSAIR.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.btnSAIR.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnSAIR.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnSAIR.ForeColor = System.Drawing.Color.MediumBlue
+        Me.btnSAIR.Image = CType(resources.GetObject("btnSAIR.Image"), System.Drawing.Image)
+        Me.btnSAIR.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnSAIR.Location = New System.Drawing.Point(11, 95)
+        Me.btnSAIR.Name = "btnSAIR"
+        Me.btnSAIR.Size = New System.Drawing.Size(152, 33)
+        Me.btnSAIR.TabIndex = 143
+        Me.btnSAIR.TabStop = False
+        Me.btnSAIR.Text = "Sair"
+        Me.btnSAIR.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.btnSAIR.UseVisualStyleBackColor = True
         '
-        'SecFLATBOTAO1
+        'btnCONSULTAS_SQL
         '
-        Me.SecFLATBOTAO1.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.SecFLATBOTAO1.FlatAppearance.BorderSize = 0
-        Me.SecFLATBOTAO1.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
-        Me.SecFLATBOTAO1.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
-        Me.SecFLATBOTAO1.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.SecFLATBOTAO1.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.SecFLATBOTAO1.ForeColor = System.Drawing.Color.MediumBlue
-        Me.SecFLATBOTAO1.Image = CType(resources.GetObject("SecFLATBOTAO1.Image"), System.Drawing.Image)
-        Me.SecFLATBOTAO1.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.SecFLATBOTAO1.Location = New System.Drawing.Point(11, 56)
-        Me.SecFLATBOTAO1.Name = "SecFLATBOTAO1"
-        Me.SecFLATBOTAO1.Size = New System.Drawing.Size(152, 33)
-        Me.SecFLATBOTAO1.TabIndex = 142
-        Me.SecFLATBOTAO1.TabStop = False
-        Me.SecFLATBOTAO1.Text = "Consultas SQL"
-        Me.SecFLATBOTAO1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.SecFLATBOTAO1.UseVisualStyleBackColor = True
+        Me.btnCONSULTAS_SQL.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.btnCONSULTAS_SQL.FlatAppearance.BorderSize = 0
+        Me.btnCONSULTAS_SQL.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
+        Me.btnCONSULTAS_SQL.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.btnCONSULTAS_SQL.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnCONSULTAS_SQL.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnCONSULTAS_SQL.ForeColor = System.Drawing.Color.MediumBlue
+        Me.btnCONSULTAS_SQL.Image = CType(resources.GetObject("btnCONSULTAS_SQL.Image"), System.Drawing.Image)
+        Me.btnCONSULTAS_SQL.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnCONSULTAS_SQL.Location = New System.Drawing.Point(11, 56)
+        Me.btnCONSULTAS_SQL.Name = "btnCONSULTAS_SQL"
+        Me.btnCONSULTAS_SQL.Size = New System.Drawing.Size(152, 33)
+        Me.btnCONSULTAS_SQL.TabIndex = 142
+        Me.btnCONSULTAS_SQL.TabStop = False
+        Me.btnCONSULTAS_SQL.Text = "Consultas SQL"
+        Me.btnCONSULTAS_SQL.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.btnCONSULTAS_SQL.UseVisualStyleBackColor = True
         '
-        'btnVER_RESULTADOS
+        'btnCONFIGURAR_CONEXAO
         '
-        Me.btnVER_RESULTADOS.Cursor = System.Windows.Forms.Cursors.Hand
-        Me.btnVER_RESULTADOS.FlatAppearance.BorderSize = 0
-        Me.btnVER_RESULTADOS.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
-        Me.btnVER_RESULTADOS.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
-        Me.btnVER_RESULTADOS.FlatStyle = System.Windows.Forms.FlatStyle.Flat
-        Me.btnVER_RESULTADOS.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.btnVER_RESULTADOS.ForeColor = System.Drawing.Color.MediumBlue
-        Me.btnVER_RESULTADOS.Image = My.Resources.Resources.configuracoes
-        Me.btnVER_RESULTADOS.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
-        Me.btnVER_RESULTADOS.Location = New System.Drawing.Point(11, 17)
-        Me.btnVER_RESULTADOS.Name = "btnVER_RESULTADOS"
-        Me.btnVER_RESULTADOS.Size = New System.Drawing.Size(152, 33)
-        Me.btnVER_RESULTADOS.TabIndex = 11
-        Me.btnVER_RESULTADOS.TabStop = False
-        Me.btnVER_RESULTADOS.Text = "Configurar conexão"
-        Me.btnVER_RESULTADOS.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
-        Me.btnVER_RESULTADOS.UseVisualStyleBackColor = True
+        Me.btnCONFIGURAR_CONEXAO.Cursor = System.Windows.Forms.Cursors.Hand
+        Me.btnCONFIGURAR_CONEXAO.FlatAppearance.BorderSize = 0
+        Me.btnCONFIGURAR_CONEXAO.FlatAppearance.MouseDownBackColor = System.Drawing.Color.FromArgb(CType(CType(144, Byte), Integer), CType(CType(200, Byte), Integer), CType(CType(232, Byte), Integer))
+        Me.btnCONFIGURAR_CONEXAO.FlatAppearance.MouseOverBackColor = System.Drawing.Color.FromArgb(CType(CType(216, Byte), Integer), CType(CType(232, Byte), Integer), CType(CType(240, Byte), Integer))
+        Me.btnCONFIGURAR_CONEXAO.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.btnCONFIGURAR_CONEXAO.Font = New System.Drawing.Font("Verdana", 8.25!, System.Drawing.FontStyle.Underline, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.btnCONFIGURAR_CONEXAO.ForeColor = System.Drawing.Color.MediumBlue
+        Me.btnCONFIGURAR_CONEXAO.Image = My.Resources.Resources.configuracoes
+        Me.btnCONFIGURAR_CONEXAO.ImageAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.btnCONFIGURAR_CONEXAO.Location = New System.Drawing.Point(11, 17)
+        Me.btnCONFIGURAR_CONEXAO.Name = "btnCONFIGURAR_CONEXAO"
+        Me.btnCONFIGURAR_CONEXAO.Size = New System.Drawing.Size(152, 33)
+        Me.btnCONFIGURAR_CONEXAO.TabIndex = 11
+        Me.btnCONFIGURAR_CONEXAO.TabStop = False
+        Me.btnCONFIGURAR_CONEXAO.Text = "Configurar conexão"
+        Me.btnCONFIGURAR_CONEXAO.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText
+        Me.btnCONFIGURAR_CONEXAO.UseVisualStyleBackColor = True
         '
         'pnlCONFIG
         '
@@ -691,9 +691,9 @@ Partial Class frmCONFIG
     Friend WithEvents imgPROC As System.Windows.Forms.PictureBox
     Friend WithEvents lblPROC As System.Windows.Forms.Label
     Friend WithEvents dgvRESULTADO As System.Windows.Forms.DataGridView
-    Friend WithEvents btnVER_RESULTADOS As Galnelia.ControlsNet.secFLATBOTAO
-    Friend WithEvents SecFLATBOTAO1 As Galnelia.ControlsNet.secFLATBOTAO
-    Friend WithEvents SecFLATBOTAO2 As Galnelia.ControlsNet.secFLATBOTAO
+    Friend WithEvents btnCONFIGURAR_CONEXAO As Galnelia.ControlsNet.secFLATBOTAO
+    Friend WithEvents btnCONSULTAS_SQL As Galnelia.ControlsNet.secFLATBOTAO
+    Friend WithEvents btnSAIR As Galnelia.ControlsNet.secFLATBOTAO
     Friend WithEvents pnlSQLCE As Galnelia.ControlsNet.secPANEL
     Friend WithEvents lblINFO_CE As System.Windows.Forms.Label
     Friend WithEvents Label3 As System.Windows.Forms.Label

@@ -756,7 +756,7 @@ Public Class frmCONFIG
         End If
     End Sub
 
-    Private Sub btnVER_RESULTADOS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVER_RESULTADOS.Click
+    Private Sub btnCONFIGURAR_CONEXAO_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCONFIGURAR_CONEXAO.Click
         pnlCONSULTAS.Visible = False
         pnlCONFIG.Visible = True
     End Sub
@@ -766,7 +766,7 @@ Public Class frmCONFIG
     ''' The technical password is asked once per form instance. After a success, later clicks open
     ''' the query panel directly.
     ''' </summary>
-    Private Sub SecFLATBOTAO1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecFLATBOTAO1.Click
+    Private Sub btnCONSULTAS_SQL_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCONSULTAS_SQL.Click
         If Not acertou_senha_tecnica Then
             Using obj As New frmSENHA_TECNICA
                 obj.ShowDialog()
@@ -782,7 +782,7 @@ Public Class frmCONFIG
         End If
     End Sub
 
-    Private Sub SecFLATBOTAO2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecFLATBOTAO2.Click
+    Private Sub btnSAIR_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSAIR.Click
         Me.Close()
     End Sub
 

@@ -4,7 +4,7 @@ Imports System.Reflection
 Public Class ConsultasTestes
 
     ''' <summary>
-    ''' frmCONFIG on the saved settings, with the query panel shown as SecFLATBOTAO1 shows it after
+    ''' frmCONFIG on the saved settings, with the query panel shown as btnCONSULTAS_SQL shows it after
     ''' the technical password, which no test can pass.
     ''' </summary>
     Private Shared Function AbrePainel() As frmCONFIG
@@ -40,7 +40,7 @@ Public Class ConsultasTestes
                                                    senha.Controls.OfType(Of TextBox).Single().Text = "masterkey"
                                                    senha.Controls.OfType(Of Button).Single().PerformClick()
                                                End Sub)
-            Janelas.Clica(config, "SecFLATBOTAO1")
+            Janelas.Clica(config, "btnCONSULTAS_SQL")
             Assert.Equal({"Senha técnica inválida"}, janelas.Mensagens)
             Assert.False(Janelas.Controle(Of Control)(config, "pnlCONSULTAS").Visible)
         End Using
@@ -166,7 +166,7 @@ Public Class ConsultasTestes
     <Fact>
     Public Sub ConfigurarConexao_VoltaAoPainelDeConfiguracao()
         Using config As frmCONFIG = AbrePainel()
-            Janelas.Clica(config, "btnVER_RESULTADOS")
+            Janelas.Clica(config, "btnCONFIGURAR_CONEXAO")
             Assert.True(Janelas.Controle(Of Control)(config, "pnlCONFIG").Visible)
             Assert.False(Janelas.Controle(Of Control)(config, "pnlCONSULTAS").Visible)
         End Using
