@@ -37,7 +37,7 @@ Partial Class frmEXEC_SCRIPT
         Me.prbPROGRESSO = New System.Windows.Forms.ProgressBar
         Me.Label3 = New System.Windows.Forms.Label
         Me.lblTIPO_BANCO = New System.Windows.Forms.Label
-        Me.lblSENHA = New System.Windows.Forms.Label
+        Me.lblNOME_BANCO1 = New System.Windows.Forms.Label
         Me.lblUSUARIO1 = New System.Windows.Forms.Label
         Me.lblSERVIDOR1 = New System.Windows.Forms.Label
         Me.Label2 = New System.Windows.Forms.Label
@@ -102,7 +102,7 @@ Partial Class frmEXEC_SCRIPT
         Me.SecPANEL1.Controls.Add(Me.prbPROGRESSO)
         Me.SecPANEL1.Controls.Add(Me.Label3)
         Me.SecPANEL1.Controls.Add(Me.lblTIPO_BANCO)
-        Me.SecPANEL1.Controls.Add(Me.lblSENHA)
+        Me.SecPANEL1.Controls.Add(Me.lblNOME_BANCO1)
         Me.SecPANEL1.Controls.Add(Me.lblUSUARIO1)
         Me.SecPANEL1.Controls.Add(Me.lblSERVIDOR1)
         Me.SecPANEL1.Controls.Add(Me.Label2)
@@ -202,14 +202,14 @@ Partial Class frmEXEC_SCRIPT
         Me.lblTIPO_BANCO.TabIndex = 130
         Me.lblTIPO_BANCO.Text = "#Tipo de banco"
         '
-        'lblSENHA
+        'lblNOME_BANCO1
         '
-        Me.lblSENHA.AutoSize = True
-        Me.lblSENHA.Location = New System.Drawing.Point(38, 132)
-        Me.lblSENHA.Name = "lblSENHA"
-        Me.lblSENHA.Size = New System.Drawing.Size(105, 13)
-        Me.lblSENHA.TabIndex = 129
-        Me.lblSENHA.Text = "#Nome do banco"
+        Me.lblNOME_BANCO1.AutoSize = True
+        Me.lblNOME_BANCO1.Location = New System.Drawing.Point(38, 132)
+        Me.lblNOME_BANCO1.Name = "lblNOME_BANCO1"
+        Me.lblNOME_BANCO1.Size = New System.Drawing.Size(105, 13)
+        Me.lblNOME_BANCO1.TabIndex = 129
+        Me.lblNOME_BANCO1.Text = "#Nome do banco"
         '
         'lblUSUARIO1
         '
@@ -270,7 +270,7 @@ Partial Class frmEXEC_SCRIPT
     Friend WithEvents lblTITULO As System.Windows.Forms.Label
     Friend WithEvents SecPANEL1 As Galnelia.ControlsNet.secPANEL
     Friend WithEvents btnFECHAR As Galnelia.ControlsNet.secBOTAO
-    Friend WithEvents lblSENHA As System.Windows.Forms.Label
+    Friend WithEvents lblNOME_BANCO1 As System.Windows.Forms.Label
     Friend WithEvents lblUSUARIO1 As System.Windows.Forms.Label
     Friend WithEvents lblSERVIDOR1 As System.Windows.Forms.Label
     Friend WithEvents Label2 As System.Windows.Forms.Label

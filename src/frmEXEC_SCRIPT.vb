@@ -15,7 +15,7 @@ Public Class frmEXEC_SCRIPT
     ''' <summary>
     ''' This results window is reused across runs and is cleared through LimpaDT.
     ''' </summary>
-    Dim j As New frmRESULTADOS
+    Dim resultados As New frmRESULTADOS
     Dim oper As TAcao
 
     Private conexao As ConexaoBancoDeDados.stuCONFIG_BANCO
@@ -55,7 +55,7 @@ Public Class frmEXEC_SCRIPT
         lblTIPO_BANCO.Text = mSessao.TraduzPalavra("Tipo de Banco", False, False) & ":"
         lblSERVIDOR1.Text = mSessao.TraduzPalavra("Servidor", False, False) & ":"
         lblUSUARIO1.Text = mSessao.TraduzPalavra("Usuário", False, False) & ":"
-        lblSENHA.Text = mSessao.TraduzPalavra("Nome do banco", False, False) & ":"
+        lblNOME_BANCO1.Text = mSessao.TraduzPalavra("Nome do banco", False, False) & ":"
 
         Select Case conexao.TipoBancoDados
 
@@ -106,7 +106,7 @@ Public Class frmEXEC_SCRIPT
 
     Private Sub objConsultas_Mensagem(ByVal Comando As String, ByVal Descricao As String, ByVal Erro As Boolean) Handles objConsultas.Mensagem
 
-        j.AdicionaLinha(Comando, Descricao)
+        resultados.AdicionaLinha(Comando, Descricao)
         If Erro Then
             ocorreu_erro = True
             'verifica se apresentou erro na conexão, tanto se estiver atualizado o banco quanto se estiver criando o mesmo
@@ -133,7 +133,7 @@ Public Class frmEXEC_SCRIPT
         objConsultas = New Consultas(mSessao, False)
         objConsultas.TimeOutResposta = 300
 
-        If Not primeira_acao_silenciosa Then j.LimpaDT()
+        If Not primeira_acao_silenciosa Then resultados.LimpaDT()
 
         If oper = TAcao.CriarBanco Then
 
@@ -272,7 +272,7 @@ Public Class frmEXEC_SCRIPT
 
     Private Sub btnVER_RESULTADOS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVER_RESULTADOS.Click
 
-        j.ShowDialog()
+        resultados.ShowDialog()
 
     End Sub
 
