@@ -68,7 +68,7 @@ Public Class frmEXEC_SCRIPT
             Case TiposBancoDeDados.FireBird
                 lblTipo.Text = "Firebird"
 
-            Case TiposBancoDeDados.SQLServerCompact
+            Case TiposBancoDeDados.SqlServerCE
                 lblTipo.Text = "SQL Server CE"
 
             Case Else
@@ -77,7 +77,7 @@ Public Class frmEXEC_SCRIPT
         End Select
 
         ' SQL Server CE has no server, so its server label is hidden.
-        If conexao.TipoBancoDados = TiposBancoDeDados.SQLServerCompact Then
+        If conexao.TipoBancoDados = TiposBancoDeDados.SqlServerCE Then
             lblServidor.Visible = False
         End If
         lblServidor.Text = conexao.NomeServidor
@@ -142,7 +142,7 @@ Public Class frmEXEC_SCRIPT
                 Case TiposBancoDeDados.SQLServer
                     arquivo = CaminhoAPP & "scripts\SQL Server\1 - criacao SQL SERVER.sql"
 
-                Case TiposBancoDeDados.SQLServerCompact
+                Case TiposBancoDeDados.SqlServerCE
                     arquivo = CaminhoAPP & "scripts\SQL Server\1 - criacao SQL SERVER.sql"
 
                 Case TiposBancoDeDados.FireBird
@@ -165,7 +165,7 @@ Public Class frmEXEC_SCRIPT
                 Case TiposBancoDeDados.SQLServer
                     arquivo = CaminhoAPP & "scripts\SQL Server\2 - atualiza SQL SERVER.sql"
 
-                Case TiposBancoDeDados.SQLServerCompact
+                Case TiposBancoDeDados.SqlServerCE
                     arquivo = CaminhoAPP & "scripts\SQL Server\2 - atualiza SQL SERVER.sql"
 
                 Case TiposBancoDeDados.FireBird
@@ -244,13 +244,7 @@ Public Class frmEXEC_SCRIPT
 
     Private Sub executar_script(ByVal objeto As Object)
 
-        Dim script As String
-        Dim arquivo As String
-
-        script = CType(objeto, String())(0).ToString()
-        arquivo = CType(objeto, String())(1).ToString()
-
-        objConsultas.ExecutaScripts(script, arquivo)
+        objConsultas.ExecutaScripts(CType(objeto, String())(0), CType(objeto, String())(1))
 
     End Sub
 

@@ -10,8 +10,6 @@ Namespace Galnelia.Comum
         Firebird
         SqlServerCE
         ADO_Net
-        ' The same engine as SqlServerCE under the name that frmEXEC_SCRIPT reads.
-        SQLServerCompact = SqlServerCE
     End Enum
 
 End Namespace
